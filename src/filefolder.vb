@@ -9,7 +9,7 @@ Public Module filefolder
     Public Function getfilename(ByVal fullpath As String) As String
         Dim fi As New FileInfo(fullpath)
         Dim shortpath As String = getfilenameext(fullpath)
-        Return shortpath.Replace("." & getfileext(fullpath), "")
+        Return shortpath.Substring(0, shortpath.Length - fi.Extension.Length)
     End Function
     Public Function getfileext(ByVal fullpath As String) As String
         Dim fi As New FileInfo(fullpath)
@@ -29,10 +29,10 @@ Public Module filefolder
     End Function
 
     Public Function issameext(ByVal fullpath As String, ByVal extcompare As String) As Boolean
-        Return ""
+        Return getfileext(fullpath) = extcompare.Replace(".", "").ToLower
     End Function
     Public Function issamefile(ByVal fullpath As String, ByVal filecompare As String) As Boolean
-        Return ""
+        Return getfilenameext(fullpath).ToLower = getfilenameext(filecompare).ToLower
     End Function
     Public Function isfile(ByVal fullpath As String) As Boolean
         If File.Exists(fullpath) Then
@@ -72,6 +72,7 @@ Public Module filefolder
     Public Function iswriteable(ByVal dir As String) As Boolean
         Dim tempdfile As String = dir + "\test.txt"
         Try
+            File.WriteAllText(tempdfile, "")
             deletefile(tempdfile)
             Return (True)
         Catch ex As Exception
