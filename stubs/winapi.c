@@ -6,8 +6,9 @@
 
 int OpenProcessToken(intptr_t process, uint32_t access, intptr_t *token)
 {
+    (void)process;
     (void)access;
-    *token = process ? process : 1;
+    *token = 1;
     return 1;
 }
 
