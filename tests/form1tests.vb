@@ -48,6 +48,7 @@ Public Class form1tests
         File.WriteAllText(frm.localpath & "same.dll", "same")
         File.WriteAllText(frm.localpath & "wrong.dll", "listed")
         updatexml.createxml(frm.localpath)
+        ' made again, it must leave out the update.xml that is now there
         updatexml.createxml(frm.localpath)
         File.WriteAllText(frm.localpath & "wrong.dll", "other")
         File.WriteAllText(install & "new.dll", "old")
