@@ -14,6 +14,7 @@ Public Class Form1
         AddHandler bw.DoWork, AddressOf bwdo
         AddHandler bw.RunWorkerCompleted, AddressOf bwdone
         AddHandler bwcontinue.DoWork, AddressOf bwcontinuedo
+        AddHandler bwcontinue.RunWorkerCompleted, AddressOf bwcontinuedone
     End Sub
     Public Sub securitycheck()
         Dim processIsNotElevated, processIsNotInAdminRole As Boolean
@@ -145,6 +146,14 @@ Public Class Form1
         Else
             Invoke(New dlgt_lbltxt(AddressOf dlgtlbltxt), lblerror, "EDSA is up to date.")
             Invoke(New dlgt_lblcolor(AddressOf dlgtlblcolor), lblerror, Drawing.Color.Green)
+        End If
+    End Sub
+    Public Sub bwcontinuedone(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            lblstat.Text = lblstat.Text & vbCrLf & e.Error.Message
+            lblerror.Text = "Failed to update."
+            lblerror.ForeColor = Drawing.Color.Red
+            dlgtformresize(Me, lblstat.Width + 32, lblstat.Height + 125)
         End If
     End Sub
     Public Sub processmd5(ByVal filename As String, ByVal updatemd5 As String)

@@ -9,11 +9,14 @@ Module mdfive
         If filefolder.isfile(filepath) Then
             'open the file to be hashed 
             fstream = New FileStream(filepath, FileMode.Open, FileAccess.Read)
-            'compute the hash 
-            shash.ComputeHash(fstream)
-            'close and dispose the file 
-            fstream.Close()
-            fstream.Dispose()
+            Try
+                'compute the hash 
+                shash.ComputeHash(fstream)
+            Finally
+                'close and dispose the file 
+                fstream.Close()
+                fstream.Dispose()
+            End Try
             Dim hash() As Byte = shash.Hash
             Dim hashstr As New StringBuilder
 

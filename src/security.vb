@@ -18,6 +18,9 @@ Public Module security
     <DllImport("advapi32.dll", SetLastError:=True)> _
     Private Function OpenProcessToken(ByVal ProcessHandle As IntPtr, ByVal DesiredAccess As UInt32, ByRef TokenHandle As IntPtr) As Boolean
     End Function
+    <DllImport("advapi32.dll", SetLastError:=True)> _
+    Private Function GetTokenInformation(ByVal TokenHandle As IntPtr, ByVal TokenInformationClass As Integer, ByRef TokenInformation As Integer, ByVal TokenInformationLength As Integer, ByRef ReturnLength As Integer) As Boolean
+    End Function
     Public Function IsProcessElevated() As Boolean
         Dim processHandle As IntPtr = System.Diagnostics.Process.GetCurrentProcess.Handle
         Dim tokenHandle As IntPtr
@@ -31,10 +34,13 @@ Public Module security
             Throw New System.ComponentModel.Win32Exception(System.Runtime.InteropServices.Marshal.GetLastWin32Error())
         Else
             Try
-                elevated = System.Security.Principal.WindowsIdentity.GetCurrent.IsSystem
+                ' TokenElevation (class 20) holds a nonzero TokenIsElevated when the token is elevated
+                Dim tokenelevation, returnlength As Integer
+                elevated = GetTokenInformation(tokenHandle, 20, tokenelevation, 4, returnlength) And tokenelevation <> 0
             Catch
                 Throw New System.ComponentModel.Win32Exception(System.Runtime.InteropServices.Marshal.GetLastWin32Error())
             Finally
+                safeHandle.Dispose()
             End Try
             Return elevated
         End If

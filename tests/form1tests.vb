@@ -98,6 +98,16 @@ Public Class form1tests
             Assert.Equal("new", File.ReadAllText(install & name))
             Assert.Equal("EDSA is up to date.", frm.lblerror.Text)
             Assert.Equal(Drawing.Color.Green, frm.lblerror.ForeColor)
+
+            ' a corrupt update.xml stops the worker: its error must show as a failure
+            File.WriteAllText(updatedir & "update.xml", "not xml")
+            filefolder.deletefile(frm.localpath & "update.xml")
+            frm.bwcontinue.RunWorkerAsync()
+            Do While frm.bwcontinue.IsBusy
+                Application.DoEvents()
+            Loop
+            Assert.Equal("Failed to update.", frm.lblerror.Text)
+            Assert.Equal(Drawing.Color.Red, frm.lblerror.ForeColor)
         Finally
             server.Kill()
             filefolder.deletefile(frm.localpath & "update.xml")
