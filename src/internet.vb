@@ -10,7 +10,6 @@ Module internet
         End If
     End Function
     Public Sub downloadfile(ByVal url As String)
-        Dim filepath As String = url
         Dim file As String = url.Substring(url.LastIndexOf("/") + 1)
         Try
             Dim wclient As New WebClient()

@@ -24,7 +24,6 @@ Public Module security
     Public Function IsProcessElevated() As Boolean
         Dim processHandle As IntPtr = System.Diagnostics.Process.GetCurrentProcess.Handle
         Dim tokenHandle As IntPtr
-        Dim sixteenBytes As IntPtr = New IntPtr(16)
         Dim TOKEN_READ As UInt32 = &H20008
         Dim ret As Boolean
         Dim elevated As Boolean
