@@ -135,7 +135,7 @@ Public Class Form1
             readxml(xmlpath, "R")
 
         End If
-        Invoke(New dlgt_formresize(AddressOf dlgtformresize), Me, lblstat.Width + 32, lblstat.Height + 50 + 50)
+        Invoke(New dlgt_formresize(AddressOf dlgtformresize), Me, lblstat.Width + 32, lblstat.Height + 100)
         If missfilecnt <> 0 Then
             MsgBox("Update file not complete, please download again or connect to the internet.")
             haserr = True
@@ -214,7 +214,7 @@ Public Class Form1
         End If
     End Function
     Public Sub xmldownload(ByVal xmlpath As String)
-        internet.downloadfile("http://updates.example/software/edsa/update/update.xml")
+        internet.downloadfile(webpath & "update.xml")
         readxml(xmlpath, "D")
     End Sub
     Public Function iscurrentfile(ByVal filemd5 As String, ByVal updatemd5 As String) As Boolean
