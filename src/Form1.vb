@@ -17,14 +17,14 @@ Public Class Form1
         AddHandler bwcontinue.RunWorkerCompleted, AddressOf bwcontinuedone
     End Sub
     Public Sub securitycheck()
-        Dim processIsNotElevated, processIsNotInAdminRole As Boolean
-        processIsNotInAdminRole = security.IsRunAsAdmin()
-        processIsNotElevated = security.IsProcessElevated()
-        If (processIsNotInAdminRole = False Or processIsNotElevated = False) And Environment.OSVersion.Version.Major >= 6 Then
+        Dim processIsElevated, processIsInAdminRole As Boolean
+        processIsInAdminRole = security.IsRunAsAdmin()
+        processIsElevated = security.IsProcessElevated()
+        If (processIsInAdminRole = False Or processIsElevated = False) And Environment.OSVersion.Version.Major >= 6 Then
             ' check windows version for vista (major ver =6) and up 
             MsgBox("you need administrative privelages to continue")
             ' respawn elevated if user doesnt have admin mode or hasn't been elevated
-            If processIsNotElevated = False Then
+            If processIsElevated = False Then
                 Dim ElevatedProcess As New ProcessStartInfo
                 ElevatedProcess.UseShellExecute = True
                 ElevatedProcess.WorkingDirectory = Environment.CurrentDirectory
